@@ -4,7 +4,6 @@ Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
-Imports System.Windows
 Imports System.Windows.Threading
 Imports OxyPlot
 
@@ -491,9 +490,8 @@ Partial Public Class mReaderObject
                 ' reader confirms.
                 EliteSetClear = True
             ElseIf ReaderType = ReaderTypes.Octal Then
-                ReaderSetReaderCommand = "clear_history"
                 ReaderSetIsBusy = True
-                ReaderSetTimeconnect()
+                ReaderSetTimeconnect("clear_history")
             End If
         End If
     End Sub
@@ -1227,11 +1225,11 @@ Partial Public Class mReaderObject
     ''' <summary>
     ''' One-shot exchange on port 9999: connect, send one command, read one reply, close. Each step
     ''' has its own Try, so a failure in any of them still reaches the last line and clears
-    ''' ReaderSetIsBusy.
+    ''' ReaderSetIsBusy. The command sent is a setdate unless another one is given.
     ''' </summary>
-    Private Async Sub ReaderSetTimeconnect()
+    Private Async Sub ReaderSetTimeconnect(Optional ByVal sCommand As String = Nothing)
         Dim d As Date = Now.AddSeconds(1)
-        ReaderSetReaderCommand = "setdate." & d.Year - 2000 & Make2(d.Month) & Make2(d.Day) & Make2(d.Hour) & ":" & Make2(d.Minute) & ":" & Make2(d.Second)
+        ReaderSetReaderCommand = If(sCommand, "setdate." & d.Year - 2000 & Make2(d.Month) & Make2(d.Day) & Make2(d.Hour) & ":" & Make2(d.Minute) & ":" & Make2(d.Second))
 
         Try
             ReaderSetClient = New TcpClient
@@ -1283,6 +1281,7 @@ Partial Public Class mReaderObject
         If IO.File.Exists(sFile) Then
             Try
                 Dim client As New wsFiles.ValteVoFileServiceClient
+                MyParent.Settings.SetServiceAddress(client.Endpoint)
                 Dim m As IO.Stream = File.OpenRead(sFile)
                 Dim lenght As Long = m.Length
                 Dim response = Await client.UploadFileAsync(sFile, lenght, MyParent.Settings.WebToken, m)

@@ -63,6 +63,10 @@ Public Class mSettings
             SaveSettings()
         End Set
     End Property
+    ' Points a service client, made from App.config, at the host and port of these settings
+    Public Sub SetServiceAddress(ByVal E As ServiceModel.Description.ServiceEndpoint)
+        E.Address = New ServiceModel.EndpointAddress(New UriBuilder(E.Address.Uri) With {.Host = WebServiceIp, .Port = WebServicePort}.Uri)
+    End Sub
     Public Sub LoadSettings()
         Dim sSettingsFileLoc As String = "", bDataLine() As String = {}
         Try

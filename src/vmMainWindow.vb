@@ -587,6 +587,7 @@ Public Class vmMainWindow : Inherits mBase
                 Dim client As IiPicoWizRemoteWebServiceClient
                 Try
                     client = New IiPicoWizRemoteWebServiceClient
+                    Settings.SetServiceAddress(client.Endpoint)
                     Dim bSuccess As Boolean = client.WriteData(Settings.WebToken, listTagsToSend.ToArray)
                     If bSuccess Then
                         Dim siTags As New Action(Sub()
@@ -779,6 +780,7 @@ Public Class vmMainWindow : Inherits mBase
         client = New IiPicoWizRemoteWebServiceClient
         Dim TTResult As mKeepAliveResonseObject = Nothing
         Try
+            Settings.SetServiceAddress(client.Endpoint)
             TTResult = Await client.KeepAliveAsync(Settings.WebToken, TTData)
 
         Catch ex As Exception
@@ -821,6 +823,7 @@ Public Class vmMainWindow : Inherits mBase
         Try
             ' If the login fails or returns no config, the exception is caught and bSuccess stays
             ' False. The checkpoint list is then left untouched.
+            Settings.SetServiceAddress(client.Endpoint)
             Tconfig = Await client.LoginAsync(Settings.Licence, Settings.StationGUID, Environment.MachineName)
 
             ' Reset our web token
@@ -920,6 +923,9 @@ Public Class vmMainWindow : Inherits mBase
                 End Try
             Next
         End If
+
+        ' Chart the readers of the updated configuration
+        GeneratePlot()
 
     End Sub
 

@@ -1,0 +1,3 @@
+Class Application
+    ' Startup opens MainWindow (StartupUri in Application.xaml).
+End Class
