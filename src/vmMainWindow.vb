@@ -764,6 +764,11 @@ Public Class vmMainWindow : Inherits mBase
         Dim TTKey As New mKeyObject
         TTKey.StationGUID = Settings.StationGUID
 
+        ' Add the station's pings, newest first
+        For Each ping As Long In InternetPingTimes
+            DInternetPing.Add(ping)
+        Next
+
         ' Set our main keepalive
         TTData.InternetPings = DInternetPing.ToArray
         ' The station clock is sent as local-time ticks.
