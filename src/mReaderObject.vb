@@ -457,9 +457,9 @@ Partial Public Class mReaderObject
 
     ''' <summary>
     ''' Ignored while ReaderSetIsBusy is set. For Elite it sets EliteSetTime, which the running
-    ''' time-control thread picks up on its next 5-second cycle, and also starts
-    ''' ReaderSetTimeconnect. For Octal it holds ReaderSetIsBusy until the one-shot exchange
-    ''' finishes.
+    ''' time-control thread picks up on its next 5-second cycle; only when that thread is not
+    ''' running does it start ReaderSetTimeconnect, which would replace the thread's socket. For
+    ''' Octal it holds ReaderSetIsBusy until the one-shot exchange finishes.
     ''' </summary>
     Public Sub SyncReaderTime()
         If ReaderSetIsBusy = True Then
@@ -473,7 +473,7 @@ Partial Public Class mReaderObject
             ReaderTimedrift = 0
             If ReaderType = ReaderTypes.Elite Then
                 EliteSetTime = True
-                ReaderSetTimeconnect()
+                If threadEliteTimeControl Is Nothing OrElse Not threadEliteTimeControl.IsAlive Then ReaderSetTimeconnect()
             ElseIf ReaderType = ReaderTypes.Octal Then
                 ReaderSetIsBusy = True
                 ReaderSetTimeconnect()
@@ -513,7 +513,7 @@ Partial Public Class mReaderObject
         Dim mns As String = Make2(Trim(Mid(receivedString, 1, 2)))
         receivedString = Trim(Mid(receivedString, 4))
         Dim scs As String = Make2(Trim(Mid(receivedString, 1, 2)))
-        receivedString = Trim(Mid(receivedString, 10))
+        receivedString = Trim(Mid(receivedString, 5))
         mnd = Make2(Trim(receivedString))
         ' A three-character year piece is cut to its last two characters so the year field stays
         ' two wide.
@@ -815,16 +815,19 @@ Partial Public Class mReaderObject
 
         End Try
         If bSuccess Then
-            If MyThread Is Nothing Then
-                MyThread = New Threading.Thread(AddressOf evt_ParseThreads)
-                MyThread.Start()
-            Else
-                If MyThread.IsAlive = False Then
+            ' Locked against the consumer thread's last look at the queue
+            SyncLock MyQueue
+                If MyThread Is Nothing Then
                     MyThread = New Threading.Thread(AddressOf evt_ParseThreads)
                     MyThread.Start()
-                End If
+                Else
+                    If MyThread.IsAlive = False Then
+                        MyThread = New Threading.Thread(AddressOf evt_ParseThreads)
+                        MyThread.Start()
+                    End If
 
-            End If
+                End If
+            End SyncLock
         End If
 
     End Sub
@@ -909,6 +912,16 @@ Partial Public Class mReaderObject
 
             s.Clear()
         End While
+
+        ' A tag queued after the loop found the queue empty saw this thread still alive, so it is
+        ' handed to a new thread here
+        SyncLock MyQueue
+            MyThread = Nothing
+            If MyQueue.Count > 0 Then
+                MyThread = New Threading.Thread(AddressOf evt_ParseThreads)
+                MyThread.Start()
+            End If
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -1001,6 +1014,8 @@ Partial Public Class mReaderObject
                     sw.Close()
                 End Using
             Catch ex As Exception
+                MyParent.LogIt("Unable to save FS/LS files from " & ReaderName, ex.Message)
+                My.Application.Dispatcher.Invoke(Sub() isFileUploading = False, DispatcherPriority.Normal)
             End Try
 
 
@@ -1186,6 +1201,8 @@ Partial Public Class mReaderObject
 
             Try
                 sLine = Await TAGreader.ReadLineAsync()
+                ' Nothing means the reader closed the connection, which ends the loop.
+                If sLine Is Nothing Then isConnected = False
             Catch ex As Exception
                 If StopReading = False Then
                     MyParent.LogIt("Error in TAGreader.ReadLineAsync()", ex.Message)
@@ -1193,8 +1210,6 @@ Partial Public Class mReaderObject
                 End If
             End Try
 
-            ' A Nothing from ReadLineAsync at end of stream is turned into "" by Trim and skipped
-            ' as a blank line.
             If Not Trim(sLine) = "" Then
                 ' FS mode drops lines containing "LS", and LS mode drops lines containing "FS";
                 ' All and FS_LS pass everything. The matching is case-sensitive.
@@ -1282,12 +1297,13 @@ Partial Public Class mReaderObject
             Try
                 Dim client As New wsFiles.ValteVoFileServiceClient
                 MyParent.Settings.SetServiceAddress(client.Endpoint)
-                Dim m As IO.Stream = File.OpenRead(sFile)
-                Dim lenght As Long = m.Length
-                Dim response = Await client.UploadFileAsync(sFile, lenght, MyParent.Settings.WebToken, m)
-                client.Close()
-                client = Nothing
-                MyParent.LogIt("Uploaded FS/LS file for " & ReaderName, "File name:" & vbTab & IO.Path.GetFileName(sFile) & vbCrLf & "File size:" & vbTab & vbTab & lenght & " bytes.")
+                Using m As IO.Stream = File.OpenRead(sFile)
+                    Dim lenght As Long = m.Length
+                    Dim response = Await client.UploadFileAsync(sFile, lenght, MyParent.Settings.WebToken, m)
+                    client.Close()
+                    client = Nothing
+                    MyParent.LogIt("Uploaded FS/LS file for " & ReaderName, "File name:" & vbTab & IO.Path.GetFileName(sFile) & vbCrLf & "File size:" & vbTab & vbTab & lenght & " bytes.")
+                End Using
             Catch ex As Exception
                 MyParent.LogIt("unable to upload FS/LS file for reader " & ReaderName, ex.Message)
             End Try
@@ -1297,7 +1313,8 @@ Partial Public Class mReaderObject
     End Sub
     ''' <summary>
     ''' Octal control port 9997. Each received line is parsed on its own. A failing line is logged,
-    ''' and reading continues while the socket stays connected and StopReading is False.
+    ''' and reading continues while the socket stays connected, the reader has not closed it and
+    ''' StopReading is False.
     ''' </summary>
     Private Async Sub ReaderControlPortConnect()
 
@@ -1323,6 +1340,7 @@ Partial Public Class mReaderObject
                 Try
 
                     sLine = Await ControlReader.ReadLineAsync()
+                    If sLine Is Nothing Then Exit Do
                     ParseIncommingControlPortMessage(sLine)
                 Catch ex As Exception
                     MyParent.LogIt("Error receiving control message from " & ReaderName, ex.Message)

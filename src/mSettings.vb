@@ -78,7 +78,7 @@ Public Class mSettings
                 inputline = sr.ReadLine()
                 If Mid(inputline, 1, 1) <> "'" And Mid(inputline, 1, 1) <> "/" And Trim(Mid(inputline, 1, 1)) <> "" Then
                     Try
-                        bDataLine = inputline.Split(",")
+                        bDataLine = inputline.Split({","c}, 2)
                         Select Case bDataLine(0)
                             Case "LogPath"
                                 _LogPath = bDataLine(1)
@@ -102,7 +102,7 @@ Public Class mSettings
                 End If
             Loop Until inputline Is Nothing
             sr.Close()
-        Catch ex As Exception
+        Catch ex As Exception When Not File.Exists(sSettingsFileLoc)
         End Try
         'Try to get settings from ProggieData\iPicoWizRemoteClient
         If Licence = "" Then
@@ -148,7 +148,7 @@ Public Class mSettings
                     inputline = sr.ReadLine()
                     If Mid(inputline, 1, 1) <> "'" And Mid(inputline, 1, 1) <> "/" And Trim(Mid(inputline, 1, 1)) <> "" Then
                         Try
-                            bDataLine = inputline.Split(",")
+                            bDataLine = inputline.Split({","c}, 2)
                             Select Case bDataLine(0)
                                 Case "LogPath"
                                     _LogPath = bDataLine(1)

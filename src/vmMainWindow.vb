@@ -301,14 +301,17 @@ Public Class vmMainWindow : Inherits mBase
 
         If bTagSuccess Then
             ' The send thread ends whenever the buffer runs empty, so every tag that is added has
-            ' to check the thread and start it again if it has stopped.
-            If threadOut Is Nothing Then
-                StartOutThread()
-            Else
-                If threadOut.IsAlive = False Then
+            ' to check the thread and start it again if it has stopped. The check is locked
+            ' against the send thread's last look at the buffer.
+            SyncLock OutBuffer
+                If threadOut Is Nothing Then
                     StartOutThread()
+                Else
+                    If threadOut.IsAlive = False Then
+                        StartOutThread()
+                    End If
                 End If
-            End If
+            End SyncLock
         End If
     End Sub
 
@@ -391,19 +394,21 @@ Public Class vmMainWindow : Inherits mBase
 
     Public Sub CheckAndStartOutThread()
         ' While the flag is set, any further call returns without starting a thread.
-        If Me.FLAG_StartingOutThread = False Then
-            Me.FLAG_StartingOutThread = True
+        SyncLock OutBuffer
+            If Me.FLAG_StartingOutThread = False Then
+                Me.FLAG_StartingOutThread = True
 
-            If threadOut Is Nothing Then
-                StartOutThread()
-            Else
-                If threadOut.IsAlive = False Then
+                If threadOut Is Nothing Then
                     StartOutThread()
+                Else
+                    If threadOut.IsAlive = False Then
+                        StartOutThread()
+                    End If
                 End If
-            End If
 
-            Me.FLAG_StartingOutThread = False
-        End If
+                Me.FLAG_StartingOutThread = False
+            End If
+        End SyncLock
     End Sub
 
     ' Starts our thread which sends our tags to the webservice
@@ -647,6 +652,13 @@ Public Class vmMainWindow : Inherits mBase
                                   TagsSending = 0
                               End Sub)
         My.Application.Dispatcher.Invoke(sii, Windows.Threading.DispatcherPriority.Normal)
+
+        ' A tag added after the loop found the buffer empty saw this thread still alive, so it is
+        ' handed to a new thread here
+        SyncLock OutBuffer
+            threadOut = Nothing
+            If OutBuffer.Count > 0 Then StartOutThread()
+        End SyncLock
 
     End Sub
 
@@ -956,6 +968,9 @@ Public Class vmMainWindow : Inherits mBase
         End Try
 
         InternetConnected = TTIconnect
+
+        ' Only the last ten pings are kept
+        If InternetPingTimes.Count > 10 Then InternetPingTimes.RemoveAt(10)
 
         ' Set the average ping
         If InternetPingTimes.Count > 0 Then
