@@ -503,7 +503,7 @@ Partial Public Class mReaderObject
     Private Sub ParseTimeSetReturnString(ByVal receivedString As String)
         'Format: Mon Jul 3 07:55:02 2017
         receivedString = Trim(Mid(receivedString, InStr(receivedString, " ", CompareMethod.Text)))
-        Dim mnd As String = ""
+        Dim yrs As String = ""
         Dim mnth As String = StringToMonth(Trim(Mid(receivedString, 1, 3)))
         receivedString = Trim(Mid(receivedString, 4))
         Dim day As String = Make2(Trim(Mid(receivedString, 1, 2)))
@@ -514,13 +514,13 @@ Partial Public Class mReaderObject
         receivedString = Trim(Mid(receivedString, 4))
         Dim scs As String = Make2(Trim(Mid(receivedString, 1, 2)))
         receivedString = Trim(Mid(receivedString, 5))
-        mnd = Make2(Trim(receivedString))
+        yrs = Make2(Trim(receivedString))
         ' A three-character year piece is cut to its last two characters so the year field stays
         ' two wide.
-        If Len(mnd) = 3 Then mnd = Mid(mnd, 2)
+        If Len(yrs) = 3 Then yrs = Mid(yrs, 2)
 
         'RECREATE THE NORMAL STRING AND CALL ORIGIONAL
-        ParseControlDate(mnd & mnth & day & hrs & mns & scs)
+        ParseControlDate(yrs & mnth & day & hrs & mns & scs)
     End Sub
 
     ''' <summary>

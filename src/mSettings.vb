@@ -106,7 +106,7 @@ Public Class mSettings
         End Try
         'Try to get settings from ProggieData\iPicoWizRemoteClient
         If Licence = "" Then
-            GrabStettingsFormPreviousVersion()
+            GrabSettingsFromPreviousVersion()
         End If
         If StationGUID = "" Then
             _StationGUID = Guid.NewGuid.ToString
@@ -135,7 +135,7 @@ Public Class mSettings
         End Using
         GrantAccess(filename)
     End Sub
-    Private Sub GrabStettingsFormPreviousVersion()
+    Private Sub GrabSettingsFromPreviousVersion()
         Dim sSettingsFileLoc As String = "", bDataLine() As String = {}
         sSettingsFileLoc = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\iPicoWizRemoteClient\Settings.txt"
 

@@ -269,18 +269,18 @@ Public Class vmMainWindow : Inherits mBase
 
 
             ' Add values into our chart
-            Dim ABC As OxyPlot.Series.LineSeries
+            Dim readerSeries As OxyPlot.Series.LineSeries
             For Each C As mCheckpointObject In Checkpoints
                 ' There is one series per reader, bound to that reader's own drift collection.
                 ' Readers added later are not charted until this is called again.
                 For Each R As mReaderObject In C.Readers
-                    ABC = New OxyPlot.Series.LineSeries
-                    ABC.Title = R.ReaderName
-                    ABC.FontSize = 8
+                    readerSeries = New OxyPlot.Series.LineSeries
+                    readerSeries.Title = R.ReaderName
+                    readerSeries.FontSize = 8
                     ' The key "T" ties every reader's series to the left drift axis.
-                    ABC.YAxisKey = "T"
-                    ABC.ItemsSource = R.ChartReaderTimeDiff
-                    .Series.Add(ABC)
+                    readerSeries.YAxisKey = "T"
+                    readerSeries.ItemsSource = R.ChartReaderTimeDiff
+                    .Series.Add(readerSeries)
                 Next
             Next
         End With
@@ -380,16 +380,16 @@ Public Class vmMainWindow : Inherits mBase
 
     ' Returns all readers at the station, usefoul for our keep alives
     Public Function GetReadersForKeepAlive() As wsMain.mReaderObject()
-        Dim reaD As New List(Of wsMain.mReaderObject)
+        Dim readers As New List(Of wsMain.mReaderObject)
 
         ' Readers are flattened in checkpoint order, then in reader order within each checkpoint.
         For Each C As mCheckpointObject In Checkpoints
             For Each R As mReaderObject In C.Readers
-                reaD.Add(R.ToWebObject)
+                readers.Add(R.ToWebObject)
             Next
         Next
 
-        Return reaD.ToArray
+        Return readers.ToArray
     End Function
 
     Public Sub CheckAndStartOutThread()
@@ -445,7 +445,7 @@ Public Class vmMainWindow : Inherits mBase
         dCat.MinorGridlineStyle = LineStyle.None
 
         ' And make a series
-        Dim lineSeries As New OxyPlot.Series.ColumnSeries
+        Dim columnSeries As New OxyPlot.Series.ColumnSeries
 
         ' Add the last ten pings
         For Each ping As Long In InternetPingTimes
@@ -466,7 +466,7 @@ Public Class vmMainWindow : Inherits mBase
                 End If
             End If
 
-            lineSeries.Items.Add(CI)
+            columnSeries.Items.Add(CI)
         Next
 
         ' Set up our new plot model!
@@ -484,7 +484,7 @@ Public Class vmMainWindow : Inherits mBase
             ' Add our axis and series
             .Axes.Add(dCat)
             .Axes.Add(dLin)
-            .Series.Add(lineSeries)
+            .Series.Add(columnSeries)
 
             ' Redraw the plot as we've updated the data
             .InvalidatePlot(True)
