@@ -442,7 +442,7 @@ Public Class vmMainWindow : Inherits mBase
         Dim dLin As New OxyPlot.Axes.LinearAxis
         dLin.Position = OxyPlot.Axes.AxisPosition.Left
         dLin.MajorGridlineStyle = LineStyle.None
-        dCat.MinorGridlineStyle = LineStyle.None
+        dLin.MinorGridlineStyle = LineStyle.None
 
         ' And make a series
         Dim columnSeries As New OxyPlot.Series.ColumnSeries
