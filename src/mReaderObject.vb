@@ -434,8 +434,7 @@ Partial Public Class mReaderObject
     ''' </summary>
     Public Function ToWebObject() As wsMain.mReaderObject
         Dim response As New wsMain.mReaderObject
-        Dim l As New List(Of Double)
-        response.ListOfPing = l.ToArray
+        response.ListOfPing = {}
         response.ReaderBatteryCurrent = MainBatteryCurrent
         response.ReaderBatteryVoltage = MainBatteryVoltage
         response.ReaderChannelAVoltage = ChannelA
@@ -606,7 +605,6 @@ Partial Public Class mReaderObject
                     stemp = Mid(sIn, InStr(sIn, ":", CompareMethod.Text) + 1)
                     MainBatteryVoltage = CDbl(stemp)
                     Dim mavg As Double = CalcAvgVoltage(MainBatteryVoltage)
-                    Dim mcalc As Double = MainBatteryPerc
                     MainBatteryPerc = CalcVoltagePerc(mavg)
                     ChartMainBatteryPerc.Add(New DataPoint(Axes.DateTimeAxis.ToDouble(Now), MainBatteryPerc))
 
@@ -1080,7 +1078,7 @@ Partial Public Class mReaderObject
             MyParent.LogIt("Error sending datetime command to " & ReaderName, ex.Message)
         End Try
         Try
-            Dim sResults As String = ReaderSetReader.ReadLine()
+            ReaderSetReader.ReadLine()
         Catch ex As Exception
             MyParent.LogIt("Error receiving dateTime control message from " & ReaderName, ex.Message)
 
@@ -1269,9 +1267,7 @@ Partial Public Class mReaderObject
 
         ' Waits for one reply before closing the socket; the reply's content is not used.
         Try
-            Dim sResults As String
-
-            sResults = Await ReaderSetReader.ReadLineAsync()
+            Await ReaderSetReader.ReadLineAsync()
         Catch ex As Exception
             If StopReading = False Then
                 MyParent.LogIt("Error receiving dateTime control message from " & ReaderName, ex.Message)
@@ -1299,7 +1295,7 @@ Partial Public Class mReaderObject
                 MyParent.Settings.SetServiceAddress(client.Endpoint)
                 Using m As IO.Stream = File.OpenRead(sFile)
                     Dim lenght As Long = m.Length
-                    Dim response = Await client.UploadFileAsync(sFile, lenght, MyParent.Settings.WebToken, m)
+                    Await client.UploadFileAsync(sFile, lenght, MyParent.Settings.WebToken, m)
                     client.Close()
                     client = Nothing
                     MyParent.LogIt("Uploaded FS/LS file for " & ReaderName, "File name:" & vbTab & IO.Path.GetFileName(sFile) & vbCrLf & "File size:" & vbTab & vbTab & lenght & " bytes.")

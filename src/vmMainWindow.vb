@@ -503,16 +503,15 @@ Public Class vmMainWindow : Inherits mBase
             End If
 
             ' Add it to our UI
-            Dim sw As New Action(
+            ' Invoke blocks the calling thread until the UI thread has added the line.
+            My.Application.Dispatcher.Invoke(
                 Sub()
                     ' The newest entry goes first and the list is cut back to 200 entries.
                     LogString.Insert(0, sLog)
                     If LogString.Count > 200 Then
                         LogString.RemoveAt(LogString.Count - 1)
                     End If
-                End Sub)
-            ' Invoke blocks the calling thread until the UI thread has added the line.
-            My.Application.Dispatcher.Invoke(sw, Windows.Threading.DispatcherPriority.Normal)
+                End Sub, Windows.Threading.DispatcherPriority.Normal)
 
             ' Add it to the HDD
             sLog = sLog & vbCrLf
@@ -560,10 +559,7 @@ Public Class vmMainWindow : Inherits mBase
             If iTags > 0 Then
                 ' Dispatcher.Invoke runs this on the UI thread, because these properties are bound
                 ' to the form. The send thread waits until it has finished.
-                Dim siTags As New Action(Sub()
-                                             TagsSending = iTags
-                                         End Sub)
-                My.Application.Dispatcher.Invoke(siTags, Windows.Threading.DispatcherPriority.Normal)
+                My.Application.Dispatcher.Invoke(Sub() TagsSending = iTags, Windows.Threading.DispatcherPriority.Normal)
             End If
 
             If thisTagList.Count > 0 Then
@@ -595,11 +591,10 @@ Public Class vmMainWindow : Inherits mBase
                     Settings.SetServiceAddress(client.Endpoint)
                     Dim bSuccess As Boolean = client.WriteData(Settings.WebToken, listTagsToSend.ToArray)
                     If bSuccess Then
-                        Dim siTags As New Action(Sub()
-                                                     TagsSend += TagsSending
-                                                     TagsSending = 0
-                                                 End Sub)
-                        My.Application.Dispatcher.Invoke(siTags, Windows.Threading.DispatcherPriority.Normal)
+                        My.Application.Dispatcher.Invoke(Sub()
+                                                             TagsSend += TagsSending
+                                                             TagsSending = 0
+                                                         End Sub, Windows.Threading.DispatcherPriority.Normal)
                     Else
                         bRetryNeeded = True
                     End If
@@ -634,10 +629,7 @@ Public Class vmMainWindow : Inherits mBase
 
                         End Try
                     Next
-                    Dim siTags As New Action(Sub()
-                                                 TagsSending = 0
-                                             End Sub)
-                    My.Application.Dispatcher.Invoke(siTags, Windows.Threading.DispatcherPriority.Normal)
+                    My.Application.Dispatcher.Invoke(Sub() TagsSending = 0, Windows.Threading.DispatcherPriority.Normal)
 
                     Thread.Sleep(1000)
                     bRetryNeeded = False
@@ -648,10 +640,7 @@ Public Class vmMainWindow : Inherits mBase
             End If
 
         Loop
-        Dim sii As New Action(Sub()
-                                  TagsSending = 0
-                              End Sub)
-        My.Application.Dispatcher.Invoke(sii, Windows.Threading.DispatcherPriority.Normal)
+        My.Application.Dispatcher.Invoke(Sub() TagsSending = 0, Windows.Threading.DispatcherPriority.Normal)
 
         ' A tag added after the loop found the buffer empty saw this thread still alive, so it is
         ' handed to a new thread here
